@@ -101,6 +101,8 @@ Partial Class frmCSVExcel
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmCSVExcel"
+        ' Set here, not in Load: changed after the window exists, Mono makes it anew and runs Load again.
+        Me.ShowInTaskbar = False
         Me.Text = "CSV⇒Excel"
         Me.StatusStrip1.ResumeLayout(False)
         Me.StatusStrip1.PerformLayout()

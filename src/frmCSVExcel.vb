@@ -18,7 +18,6 @@ Public Class frmCSVExcel
         Me.AllowDrop = True
         Me.objProgressBar.Visible = False
         Me.CmdStop.Visible = False
-        Me.ShowInTaskbar = False
         Me.lblMessage.Text = ""
 
         Me.CmdCharCode.Items.Add("SJIS")
@@ -305,7 +304,7 @@ Public Class frmCSVExcel
             Case "sjis"
                 strDelimit = "Shift_JIS"
             Case "utf8"
-                strDelimit = "UTF8"
+                strDelimit = "UTF-8"
         End Select
 
         Try
@@ -331,9 +330,9 @@ Public Class frmCSVExcel
                     If mbolStop = True Then
                         Exit Do
                     End If
-                    ' The delimiter is picked from the second non-empty line (index 1): tab if
+                    ' The delimiter is picked from the first non-empty line (index 0): tab if
                     ' that line holds one, otherwise comma.
-                    If intCNT = 1 Then
+                    If intCNT = 0 Then
                         If strDelimic.Length = 0 Then
                             If strDataAll.IndexOf(vbTab) > -1 Then
                                 strDelimic = vbTab
