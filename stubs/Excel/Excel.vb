@@ -14,14 +14,9 @@ Public Class Application
     Public ReadOnly Property Workbooks As New Workbooks(Me)
     Public Property ActiveWorkbook As Workbook
     Public Property Selection As Object
-    Private mbolVisible As Boolean = False
 
-    Public Property Visible As Boolean
-        Get
-            Return mbolVisible
-        End Get
+    Public WriteOnly Property Visible As Boolean
         Set(value As Boolean)
-            mbolVisible = value
             If value AndAlso ActiveWorkbook IsNot Nothing Then ActiveWorkbook.ActiveSheet.Print()
         End Set
     End Property
@@ -123,13 +118,9 @@ Public Class Range
         Sheet.App.Selection = Me
     End Sub
 
-    ' Reads the first cell. An array is written along the first row, one element a cell;
-    ' any other value goes into the first cell.
-    Public Property Value As Object
-        Get
-            If Not Sheet.Values.ContainsKey(Row) OrElse Not Sheet.Values(Row).ContainsKey(Column) Then Return Nothing
-            Return Sheet.Values(Row)(Column)
-        End Get
+    ' An array is written along the first row, one element a cell; any other value goes into
+    ' the first cell.
+    Public WriteOnly Property Value As Object
         Set(value As Object)
             If Not Sheet.Values.ContainsKey(Row) Then Sheet.Values(Row) = New SortedDictionary(Of Integer, Object)
             If TypeOf value Is Array Then
