@@ -54,7 +54,7 @@ Public Class Worksheet
 
     Public ReadOnly Property Cells As Range
         Get
-            Return New Range(Me, 1, 1, 1048576, 16384)
+            Return New Range(Me, 1, 1, 16384)
         End Get
     End Property
 
@@ -63,7 +63,7 @@ Public Class Worksheet
         Get
             Dim first As Range = If(TypeOf Cell1 Is Range, Cell1, ParseAddress(Cell1))
             Dim last As Range = If(Cell2 Is Nothing, first, If(TypeOf Cell2 Is Range, Cell2, ParseAddress(Cell2)))
-            Return New Range(Me, first.Row, first.Column, last.Row, last.Column)
+            Return New Range(Me, first.Row, first.Column, last.Column)
         End Get
     End Property
 
@@ -75,7 +75,7 @@ Public Class Worksheet
             i += 1
         Loop
         Dim intRow As Integer = CInt(strAddress.Substring(i))
-        Return New Range(Me, intRow, intCol, intRow, intCol)
+        Return New Range(Me, intRow, intCol, intCol)
     End Function
 
     Friend Sub Print()
@@ -94,14 +94,13 @@ End Class
 
 Public Class Range
     Friend ReadOnly Sheet As Worksheet
-    Friend ReadOnly Row, Column, LastRow, LastColumn As Integer
+    Friend ReadOnly Row, Column, LastColumn As Integer
     Public Property NumberFormatLocal As Object
 
-    Friend Sub New(sheet As Worksheet, row As Integer, column As Integer, lastRow As Integer, lastColumn As Integer)
+    Friend Sub New(sheet As Worksheet, row As Integer, column As Integer, lastColumn As Integer)
         Me.Sheet = sheet
         Me.Row = row
         Me.Column = column
-        Me.LastRow = lastRow
         Me.LastColumn = lastColumn
     End Sub
 
@@ -110,7 +109,7 @@ Public Class Range
         Get
             Dim intRow As Integer = Row + CInt(RowIndex) - 1
             Dim intCol As Integer = Column + CInt(ColumnIndex) - 1
-            Return New Range(Sheet, intRow, intCol, intRow, intCol)
+            Return New Range(Sheet, intRow, intCol, intCol)
         End Get
     End Property
 
