@@ -61,7 +61,7 @@ Public Class frmCSVExcel
         Me.BackColor = System.Drawing.Color.Blue
         ' DoEvents lets the blue background paint before the long import starts.
         System.Windows.Forms.Application.DoEvents()
-        Call ExecuteExcel(strFileCSV)
+        Call ExecuteExcelTextFieldParser(strFileCSV)
 
         mbolEvents = False
         Me.BackColor = objColor
@@ -181,13 +181,14 @@ Public Class frmCSVExcel
 
         Dim strDataLines() As String = Nothing
         Dim intCNT As Integer = -1
+        Dim objStrStream As System.IO.StreamReader = Nothing
         Me.CmdStop.Visible = True
         Me.CmdStop.Enabled = True
         mbolStop = False
 
         Try
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
-            Dim objStrStream As System.IO.StreamReader = New System.IO.StreamReader(strFileCSV, System.Text.Encoding.GetEncoding("Shift-JIS"))
+            objStrStream = New System.IO.StreamReader(strFileCSV, System.Text.Encoding.GetEncoding("Shift-JIS"))
 
             Do
                 strDataAll = objStrStream.ReadLine
@@ -249,12 +250,11 @@ Public Class frmCSVExcel
                 Next
             End If
 
-            objStrStream.Close()
-
         Catch ex As Exception
             strMess = "処理エラーがありました."
             MessageBox.Show(Me, strMess, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
+            If objStrStream IsNot Nothing Then objStrStream.Close()
             ' bolAppQuit is set only once Excel has started. Restoring its settings and showing it
             ' hands the workbook to the user, even after an error or a stop. Excel is never quit
             ' here.
@@ -295,6 +295,7 @@ Public Class frmCSVExcel
         ' Despite its name, this holds the encoding name passed to GetEncoding.
         Dim strDelimit As String = "Shift_JIS"
         Dim strDelimic As String = ""
+        Dim objStrStreamParse As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
         Me.CmdStop.Visible = True
         Me.CmdStop.Enabled = True
         mbolStop = False
@@ -310,7 +311,7 @@ Public Class frmCSVExcel
         Try
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
-            Dim objStrStreamParse As Microsoft.VisualBasic.FileIO.TextFieldParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(strFileCSV, System.Text.Encoding.GetEncoding(strDelimit))
+            objStrStreamParse = New Microsoft.VisualBasic.FileIO.TextFieldParser(strFileCSV, System.Text.Encoding.GetEncoding(strDelimit))
 
             ' This pre-pass always reads as Shift-JIS. It only counts non-empty lines for the
             ' progress bar and finds the delimiter; the field values come from the parser, which
@@ -404,6 +405,7 @@ Public Class frmCSVExcel
             strMess = "処理エラーがありました."
             MessageBox.Show(Me, strMess, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
+            If objStrStreamParse IsNot Nothing Then objStrStreamParse.Close()
             If bolAppQuit Then
                 appExcel.DisplayAlerts = True
                 appExcel.EnableEvents = True

@@ -24,8 +24,10 @@ Public Class JobTests
     Public Sub DropWritesEachRowIntoANewSheet()
         Using form As New TestForm
             form.Quoting.Checked = True
-            Assert.Equal({"名前" & vbTab & "番号", "a,b" & vbTab & "007"},
-                         form.Drop(Csv("comma.csv", "名前,番号" & vbCrLf & vbCrLf & """a,b"",007" & vbCrLf)))
+            Dim strCSV As String = Csv("comma.csv", "名前,番号" & vbCrLf & vbCrLf & """a,b"",007" & vbCrLf)
+            Assert.Equal({"名前" & vbTab & "番号", "a,b" & vbTab & "007"}, form.Drop(strCSV))
+            ' The import leaves the file closed, free to be opened for writing.
+            File.Open(strCSV, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
             Assert.Equal({"x" & vbTab & "y,z", "1" & vbTab & "2"}, form.Drop(Csv("tab.csv", "x" & vbTab & "y,z" & vbCrLf & "1" & vbTab & "2")))
             Assert.Empty(form.Messages)
         End Using
@@ -87,12 +89,14 @@ Public Class JobTests
 
     <Fact>
     Public Sub CommandLineImportsTheFileAndExits()
-        Dim start As New ProcessStartInfo("mono", """" & GetType(frmCSVExcel).Assembly.Location & """ """ & Csv("cmd.csv", "a,b" & vbCrLf & "1,2") & """") With {
+        Dim start As New ProcessStartInfo("mono", """" & GetType(frmCSVExcel).Assembly.Location & """ """ & Csv("cmd.csv", """a,b"",c" & vbCrLf & "1,2") & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
+        ' No settings file here: quoting is on, as at a first run.
+        start.EnvironmentVariables("XDG_CONFIG_HOME") = mFolder
         Using program As Process = Process.Start(start)
             Dim output As String = program.StandardOutput.ReadToEnd()
             Assert.True(program.WaitForExit(60000))
-            Assert.Equal({"a" & vbTab & "b", "1" & vbTab & "2"}, TestForm.SheetRows(output))
+            Assert.Equal({"a,b" & vbTab & "c", "1" & vbTab & "2"}, TestForm.SheetRows(output))
         End Using
     End Sub
 
