@@ -292,9 +292,8 @@ Public Class frmCSVExcel
         Dim strDataLines() As String = Nothing
         Dim intCNT As Integer = -1
 
-        ' Despite its name, this holds the encoding name passed to GetEncoding.
-        Dim strDelimit As String = "Shift_JIS"
-        Dim strDelimic As String = ""
+        Dim strEncoding As String = "Shift_JIS"
+        Dim strDelimiter As String = ""
         Dim objStrStreamParse As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
         Me.CmdStop.Visible = True
         Me.CmdStop.Enabled = True
@@ -303,15 +302,15 @@ Public Class frmCSVExcel
         ' Any other text keeps the Shift_JIS default.
         Select Case Me.CmdCharCode.Text.ToLower()
             Case "sjis"
-                strDelimit = "Shift_JIS"
+                strEncoding = "Shift_JIS"
             Case "utf8"
-                strDelimit = "UTF-8"
+                strEncoding = "UTF-8"
         End Select
 
         Try
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
-            objStrStreamParse = New Microsoft.VisualBasic.FileIO.TextFieldParser(strFileCSV, System.Text.Encoding.GetEncoding(strDelimit))
+            objStrStreamParse = New Microsoft.VisualBasic.FileIO.TextFieldParser(strFileCSV, System.Text.Encoding.GetEncoding(strEncoding))
 
             ' This pre-pass always reads as Shift-JIS. It only counts non-empty lines for the
             ' progress bar and finds the delimiter; the field values come from the parser, which
@@ -334,11 +333,11 @@ Public Class frmCSVExcel
                     ' The delimiter is picked from the first non-empty line (index 0): tab if
                     ' that line holds one, otherwise comma.
                     If intCNT = 0 Then
-                        If strDelimic.Length = 0 Then
+                        If strDelimiter.Length = 0 Then
                             If strDataAll.IndexOf(vbTab) > -1 Then
-                                strDelimic = vbTab
+                                strDelimiter = vbTab
                             Else
-                                strDelimic = ","
+                                strDelimiter = ","
                             End If
                         End If
                     End If
@@ -358,7 +357,7 @@ Public Class frmCSVExcel
             If strDataLines Is Nothing OrElse strDataLines.Length = 0 Then Exit Try
 
             objStrStreamParse.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
-            objStrStreamParse.SetDelimiters(strDelimic)
+            objStrStreamParse.SetDelimiters(strDelimiter)
             objStrStreamParse.HasFieldsEnclosedInQuotes = ChkChar34.Checked
             objStrStreamParse.TrimWhiteSpace = False
 
