@@ -30,7 +30,7 @@ Partial Class frmCSVExcel
         Me.CmdStop = New System.Windows.Forms.Button()
         Me.ChkChar34 = New System.Windows.Forms.CheckBox()
         Me.objToolTip = New System.Windows.Forms.ToolTip(Me.components)
-        Me.CmdCharCode = New System.Windows.Forms.ComboBox()
+        Me.CmbCharCode = New System.Windows.Forms.ComboBox()
         Me.StatusStrip1.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -77,21 +77,21 @@ Partial Class frmCSVExcel
         Me.objToolTip.SetToolTip(Me.ChkChar34, """""で囲まれている")
         Me.ChkChar34.UseVisualStyleBackColor = True
         '
-        'CmdCharCode
+        'CmbCharCode
         '
-        Me.CmdCharCode.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.CmdCharCode.FormattingEnabled = True
-        Me.CmdCharCode.Location = New System.Drawing.Point(2, 28)
-        Me.CmdCharCode.Name = "CmdCharCode"
-        Me.CmdCharCode.Size = New System.Drawing.Size(61, 21)
-        Me.CmdCharCode.TabIndex = 3
+        Me.CmbCharCode.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.CmbCharCode.FormattingEnabled = True
+        Me.CmbCharCode.Location = New System.Drawing.Point(2, 28)
+        Me.CmbCharCode.Name = "CmbCharCode"
+        Me.CmbCharCode.Size = New System.Drawing.Size(61, 21)
+        Me.CmbCharCode.TabIndex = 3
         '
         'frmCSVExcel
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(7.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(167, 73)
-        Me.Controls.Add(Me.CmdCharCode)
+        Me.Controls.Add(Me.CmbCharCode)
         Me.Controls.Add(Me.ChkChar34)
         Me.Controls.Add(Me.CmdStop)
         Me.Controls.Add(Me.StatusStrip1)
@@ -116,5 +116,5 @@ Partial Class frmCSVExcel
     Friend WithEvents lblMessage As ToolStripStatusLabel
     Friend WithEvents ChkChar34 As System.Windows.Forms.CheckBox
     Friend WithEvents objToolTip As System.Windows.Forms.ToolTip
-    Friend WithEvents CmdCharCode As System.Windows.Forms.ComboBox
+    Friend WithEvents CmbCharCode As System.Windows.Forms.ComboBox
 End Class

@@ -20,9 +20,9 @@ Public Class frmCSVExcel
         Me.CmdStop.Visible = False
         Me.lblMessage.Text = ""
 
-        Me.CmdCharCode.Items.Add("SJIS")
-        Me.CmdCharCode.Items.Add("UTF8")
-        Me.CmdCharCode.Text = "SJIS"
+        Me.CmbCharCode.Items.Add("SJIS")
+        Me.CmbCharCode.Items.Add("UTF8")
+        Me.CmbCharCode.Text = "SJIS"
 
         Call GetSaveFormSetting(eGetSave.eGet)
         mbolEvents = False
@@ -107,11 +107,11 @@ Public Class frmCSVExcel
                         Me.BackColor = System.Drawing.Color.Blue
                         System.Windows.Forms.Application.DoEvents()
 
-                        Me.CmdCharCode.Enabled = False
+                        Me.CmbCharCode.Enabled = False
                         Me.ChkChar34.Enabled = False
 
                         Call ExecuteExcelTextFieldParser(files(0))
-                        Me.CmdCharCode.Enabled = True
+                        Me.CmbCharCode.Enabled = True
                         Me.ChkChar34.Enabled = True
                         ' Remembering the path stops the same file from being imported again each
                         ' time the drag re-enters the window.
@@ -158,7 +158,7 @@ Public Class frmCSVExcel
     End Sub
 
 
-    Private Sub CmdCharCode_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CmdCharCode.SelectedIndexChanged
+    Private Sub CmbCharCode_SelectedIndexChanged(sender As Object, e As EventArgs) Handles CmbCharCode.SelectedIndexChanged
         If mbolEvents = True Then Exit Sub
         ' Clearing the remembered path lets the same file be imported again with the new encoding.
         mPrevFileFull = ""
@@ -300,7 +300,7 @@ Public Class frmCSVExcel
         mbolStop = False
 
         ' Any other text keeps the Shift_JIS default.
-        Select Case Me.CmdCharCode.Text.ToLower()
+        Select Case Me.CmbCharCode.Text.ToLower()
             Case "sjis"
                 strEncoding = "Shift_JIS"
             Case "utf8"

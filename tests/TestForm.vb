@@ -14,7 +14,7 @@ Public Class TestForm
 
     Public ReadOnly Property Encodings As ComboBox
         Get
-            Return Controls("CmdCharCode")
+            Return Controls("CmbCharCode")
         End Get
     End Property
 
