@@ -30,7 +30,7 @@ Public Class frmCSVExcel
     Private Sub frmCSVExcel_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         Dim cmds() As String
         Dim strFileCSV As String
-        Dim strExtendeName As String = ""
+        Dim strExtendName As String = ""
         Dim strMess As String = ""
 
         ' Shown can fire more than once, but the command-line import must run only once.
@@ -46,11 +46,11 @@ Public Class frmCSVExcel
         End If
 
         strFileCSV = cmds(1)
-        strExtendeName = pGetFileName2ExtendNameNet(strFileCSV)
-        If strExtendeName.ToLower <> "csv" Then
+        strExtendName = pGetFileName2ExtendNameNet(strFileCSV)
+        If strExtendName.ToLower <> "csv" Then
             strMess = "CSVファイル以外は処理できません."
             strMess = strMess & vbCrLf & "拡張子は、csvが対象です."
-            strMess = strMess & vbCrLf & "選択されたファイルの拡張子は、" & strExtendeName
+            strMess = strMess & vbCrLf & "選択されたファイルの拡張子は、" & strExtendName
             MessageBox.Show(Me, strMess, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub
         End If
@@ -79,7 +79,7 @@ Public Class frmCSVExcel
         ' GetData gives Nothing when the drag carries no files.
         Dim files() As String = DirectCast(e.Data.GetData(DataFormats.FileDrop), String())
         Dim strMess As String = ""
-        Dim strExtendeName As String = ""
+        Dim strExtendName As String = ""
 
         If files Is Nothing Then Exit Sub
 
@@ -90,8 +90,8 @@ Public Class frmCSVExcel
             MessageBox.Show(Me, strMess, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         ElseIf mPrevFileFull <> files(0) Then
 
-            strExtendeName = pGetFileName2ExtendNameNet(files(0))
-            Select Case strExtendeName.ToLower()
+            strExtendName = pGetFileName2ExtendNameNet(files(0))
+            Select Case strExtendName.ToLower()
                 Case "csv"
                     ' Reached only when the path differs from the previous one exactly, so this
                     ' catches the same file given with different letter case.
@@ -127,7 +127,7 @@ Public Class frmCSVExcel
                 Case Else
                     strMess = "CSVファイル以外は処理できません."
                     strMess = strMess & vbCrLf & "拡張子は、csvが対象です."
-                    strMess = strMess & vbCrLf & "選択されたファイルの拡張子は、" & strExtendeName
+                    strMess = strMess & vbCrLf & "選択されたファイルの拡張子は、" & strExtendName
                     MessageBox.Show(Me, strMess, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                     mPrevFileFull = files(0)
             End Select
