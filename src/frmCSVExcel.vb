@@ -170,7 +170,7 @@ Public Class frmCSVExcel
         Dim strDataAll As String = ""
         Dim intLen As Integer = 0
         Dim strMess As String = ""
-        Dim bolAppQuit As Boolean = False
+        Dim bolAppStarted As Boolean = False
         Dim bolEnd As Boolean = False
         Dim appExcel As Microsoft.Office.Interop.Excel.Application = Nothing
         Dim objWB As Microsoft.Office.Interop.Excel.Workbook = Nothing
@@ -211,7 +211,7 @@ Public Class frmCSVExcel
 
                 appExcel = New Microsoft.Office.Interop.Excel.Application()
 
-                bolAppQuit = True
+                bolAppStarted = True
                 appExcel.DisplayAlerts = False
                 appExcel.EnableEvents = False
                 appExcel.ScreenUpdating = False
@@ -255,10 +255,9 @@ Public Class frmCSVExcel
             MessageBox.Show(Me, strMess, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             If objStrStream IsNot Nothing Then objStrStream.Close()
-            ' bolAppQuit is set only once Excel has started. Restoring its settings and showing it
-            ' hands the workbook to the user, even after an error or a stop. Excel is never quit
-            ' here.
-            If bolAppQuit Then
+            ' Once Excel has started, restoring its settings and showing it hands the workbook to
+            ' the user, even after an error or a stop. Excel is never quit here.
+            If bolAppStarted Then
                 appExcel.DisplayAlerts = True
                 appExcel.EnableEvents = True
                 appExcel.ScreenUpdating = True
@@ -280,7 +279,7 @@ Public Class frmCSVExcel
         Dim strDataAll As String = ""
         Dim intLen As Integer = 0
         Dim strMess As String = ""
-        Dim bolAppQuit As Boolean = False
+        Dim bolAppStarted As Boolean = False
         Dim bolEnd As Boolean = False
         Dim appExcel As Microsoft.Office.Interop.Excel.Application = Nothing
         Dim objWB As Microsoft.Office.Interop.Excel.Workbook = Nothing
@@ -352,7 +351,7 @@ Public Class frmCSVExcel
             objStrStream.Close()
 
 
-            ' Exit Try still runs Finally, but bolAppQuit is still False, so an empty file opens
+            ' Exit Try still runs Finally, but bolAppStarted is still False, so an empty file opens
             ' no Excel.
             If strDataLines Is Nothing OrElse strDataLines.Length = 0 Then Exit Try
 
@@ -363,7 +362,7 @@ Public Class frmCSVExcel
 
             appExcel = New Microsoft.Office.Interop.Excel.Application()
 
-            bolAppQuit = True
+            bolAppStarted = True
             appExcel.DisplayAlerts = False
             appExcel.EnableEvents = False
             appExcel.ScreenUpdating = False
@@ -405,7 +404,7 @@ Public Class frmCSVExcel
             MessageBox.Show(Me, strMess, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
             If objStrStreamParse IsNot Nothing Then objStrStreamParse.Close()
-            If bolAppQuit Then
+            If bolAppStarted Then
                 appExcel.DisplayAlerts = True
                 appExcel.EnableEvents = True
                 appExcel.ScreenUpdating = True
