@@ -171,12 +171,10 @@ Public Class frmCSVExcel
         Dim intLen As Integer = 0
         Dim strMess As String = ""
         Dim bolAppStarted As Boolean = False
-        Dim bolEnd As Boolean = False
         Dim appExcel As Microsoft.Office.Interop.Excel.Application = Nothing
         Dim objWB As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim objWS As Microsoft.Office.Interop.Excel.Worksheet = Nothing
         Dim lngIndex As Long = 0
-        Dim lngCntMax As Long = 0
         Dim strDataArray() As String = Nothing
 
         Dim strDataLines() As String = Nothing
@@ -277,15 +275,12 @@ Public Class frmCSVExcel
     Private Sub ExecuteExcelTextFieldParser(ByVal strFileCSV As String)
         Me.objProgressBar.Visible = True
         Dim strDataAll As String = ""
-        Dim intLen As Integer = 0
         Dim strMess As String = ""
         Dim bolAppStarted As Boolean = False
-        Dim bolEnd As Boolean = False
         Dim appExcel As Microsoft.Office.Interop.Excel.Application = Nothing
         Dim objWB As Microsoft.Office.Interop.Excel.Workbook = Nothing
         Dim objWS As Microsoft.Office.Interop.Excel.Worksheet = Nothing
         Dim lngIndex As Long = 0
-        Dim lngCntMax As Long = 0
         Dim strDataArray() As String = Nothing
 
         Dim strDataLines() As String = Nothing
@@ -424,7 +419,6 @@ Public Class frmCSVExcel
         Dim strFileName As String = ""
         Dim strData As String
         Dim intLen As Integer = 0
-        Dim lngCnt As Double = 0D
         Dim strKey As String
         Dim fs2 As System.IO.StreamReader
         Dim sw As System.IO.StreamWriter
