@@ -213,7 +213,6 @@ Public Class frmCSVExcel
                 appExcel.DisplayAlerts = False
                 appExcel.EnableEvents = False
                 appExcel.ScreenUpdating = False
-                appExcel.EnableEvents = False
                 appExcel.Workbooks.Add()
                 ' Manual calculation and no screen updates while writing. Finally restores both.
                 appExcel.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationManual
@@ -361,7 +360,6 @@ Public Class frmCSVExcel
             appExcel.DisplayAlerts = False
             appExcel.EnableEvents = False
             appExcel.ScreenUpdating = False
-            appExcel.EnableEvents = False
             appExcel.Workbooks.Add()
             appExcel.Calculation = Microsoft.Office.Interop.Excel.XlCalculation.xlCalculationManual
             objWB = appExcel.ActiveWorkbook
